@@ -140,4 +140,32 @@ Partial Public Class ImportPage
     '''该声明，从设计器文件到代码隐藏文件。
     '''</remarks>
     Friend WithEvents ImportBtn As Global.Microsoft.Phone.Shell.ApplicationBarIconButton
+    
+    Private _contentLoaded As Boolean
+    
+    '''<summary>
+    '''InitializeComponent
+    '''</summary>
+    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
+    Public Sub InitializeComponent()
+        If _contentLoaded Then
+            Return
+        End If
+        _contentLoaded = true
+        Global.System.Windows.Application.LoadComponent(Me, New Global.System.Uri("/BingFlashCardVB;component/ImportPage.xaml", Global.System.UriKind.Relative))
+        Me.LayoutRoot = CType(Me.FindName("LayoutRoot"),Global.System.Windows.Controls.Grid)
+        Me.TitlePanel = CType(Me.FindName("TitlePanel"),Global.System.Windows.Controls.StackPanel)
+        Me.ApplicationTitle = CType(Me.FindName("ApplicationTitle"),Global.System.Windows.Controls.TextBlock)
+        Me.ContentPanel = CType(Me.FindName("ContentPanel"),Global.System.Windows.Controls.Grid)
+        Me.IP1 = CType(Me.FindName("IP1"),Global.System.Windows.Controls.TextBox)
+        Me.IP2 = CType(Me.FindName("IP2"),Global.System.Windows.Controls.TextBox)
+        Me.IP3 = CType(Me.FindName("IP3"),Global.System.Windows.Controls.TextBox)
+        Me.IP4 = CType(Me.FindName("IP4"),Global.System.Windows.Controls.TextBox)
+        Me.Port = CType(Me.FindName("Port"),Global.System.Windows.Controls.TextBox)
+        Me.DownloadProgress = CType(Me.FindName("DownloadProgress"),Global.System.Windows.Controls.Slider)
+        Me.InfoBoxViewer = CType(Me.FindName("InfoBoxViewer"),Global.System.Windows.Controls.ScrollViewer)
+        Me.InfoBox = CType(Me.FindName("InfoBox"),Global.System.Windows.Controls.TextBlock)
+        Me.ConnectBtn = CType(Me.FindName("ConnectBtn"),Global.Microsoft.Phone.Shell.ApplicationBarIconButton)
+        Me.ImportBtn = CType(Me.FindName("ImportBtn"),Global.Microsoft.Phone.Shell.ApplicationBarIconButton)
+    End Sub
 End Class

@@ -81,7 +81,7 @@ Partial Public Class MainPage
         End If
     End Sub
     Private Sub loadSettings()
-        Dim settings As IsolatedStorage.IsolatedStorageSettings = IsolatedStorageSettings.ApplicationSettings
+        Dim settings As IsolatedStorageSettings = IsolatedStorageSettings.ApplicationSettings
         If settings.Contains("AutoRotate") Then
             SupportedOrientations = SupportedPageOrientation.PortraitOrLandscape
 
@@ -547,7 +547,7 @@ Partial Public Class MainPage
 
     End Sub
     Private Sub SaveCurrentWord()
-        Dim settings As IsolatedStorage.IsolatedStorageSettings = IsolatedStorageSettings.ApplicationSettings
+        Dim settings As IsolatedStorageSettings = IsolatedStorageSettings.ApplicationSettings
         If Not settings.Contains("LastWord") Then
             settings.Add("LastWord", EngBox.Text)
             settings.Save()
@@ -651,7 +651,7 @@ Partial Public Class MainPage
     End Sub
     Private Sub ShowLastword()
         Dim LastWord As String = ""
-        Dim settings As IsolatedStorage.IsolatedStorageSettings = IsolatedStorageSettings.ApplicationSettings
+        Dim settings As IsolatedStorageSettings = IsolatedStorageSettings.ApplicationSettings
         If settings.Contains("LastWord") Then
             LastWord = TryCast(IsolatedStorageSettings.ApplicationSettings("LastWord"), String)
             ShowThisWord(LastWord)
