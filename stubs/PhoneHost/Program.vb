@@ -62,6 +62,8 @@ Module Program
     ''' <summary>Does one touch, runs the work it started, and prints the screen; a crash closes the app.</summary>
     Private Sub Run(touch As Action)
         Try
+            ' Timer ticks that fell due while the user was typing come first.
+            If App IsNot Nothing Then Dispatcher.Run(0, True)
             touch()
             If App IsNot Nothing Then Dispatcher.Run(WorkLimit, True)
         Catch ex As Exception
