@@ -1,8 +1,7 @@
 ' Stand-in for the phone's background transfer service: Add downloads the request's address over
-' HTTP in the background into the isolated-store path that DownloadLocation names, and reports
-' progress and status on the app's dispatcher.
+' HTTP in the background into the isolated-store path that DownloadLocation names. The request's
+' state follows the download; its events run on the dispatcher of the app that handles them.
 Imports System.Collections.Generic
-Imports System.IO
 Imports System.IO.IsolatedStorage
 Imports System.Net.Http
 Imports System.Windows.Threading
@@ -26,6 +25,8 @@ Namespace Microsoft.Phone.BackgroundTransfer
 
     Public NotInheritable Class BackgroundTransferRequest
         Implements IDisposable
+        Private ReadOnly _statusHandlers As New List(Of (Dispatcher, EventHandler(Of BackgroundTransferEventArgs)))
+        Private ReadOnly _progressHandlers As New List(Of (Dispatcher, EventHandler(Of BackgroundTransferEventArgs)))
 
         Public Sub New(requestUri As Uri)
             Me.RequestUri = requestUri
@@ -40,23 +41,79 @@ Namespace Microsoft.Phone.BackgroundTransfer
         Public Property TransferError As Exception
         Public Property BytesReceived As Long
         Public Property TotalBytesToReceive As Long = -1
-        Public Event TransferStatusChanged As EventHandler(Of BackgroundTransferEventArgs)
-        Public Event TransferProgressChanged As EventHandler(Of BackgroundTransferEventArgs)
+
+        ' A handler runs on the dispatcher of the app that added it: once that app has closed, its
+        ' handlers no longer run, as on the phone, where they end with the app's process.
+        Public Custom Event TransferStatusChanged As EventHandler(Of BackgroundTransferEventArgs)
+            AddHandler(value As EventHandler(Of BackgroundTransferEventArgs))
+                SyncLock _statusHandlers
+                    _statusHandlers.Add((Dispatcher.Current, value))
+                End SyncLock
+            End AddHandler
+            RemoveHandler(value As EventHandler(Of BackgroundTransferEventArgs))
+                SyncLock _statusHandlers
+                    _statusHandlers.Remove((Dispatcher.Current, value))
+                End SyncLock
+            End RemoveHandler
+            RaiseEvent(sender As Object, e As BackgroundTransferEventArgs)
+                Raise(_statusHandlers)
+            End RaiseEvent
+        End Event
+
+        Public Custom Event TransferProgressChanged As EventHandler(Of BackgroundTransferEventArgs)
+            AddHandler(value As EventHandler(Of BackgroundTransferEventArgs))
+                SyncLock _progressHandlers
+                    _progressHandlers.Add((Dispatcher.Current, value))
+                End SyncLock
+            End AddHandler
+            RemoveHandler(value As EventHandler(Of BackgroundTransferEventArgs))
+                SyncLock _progressHandlers
+                    _progressHandlers.Remove((Dispatcher.Current, value))
+                End SyncLock
+            End RemoveHandler
+            RaiseEvent(sender As Object, e As BackgroundTransferEventArgs)
+                Raise(_progressHandlers)
+            End RaiseEvent
+        End Event
+
+        Private Sub Raise(handlers As List(Of (Dispatcher, EventHandler(Of BackgroundTransferEventArgs))))
+            SyncLock handlers
+                For Each pair In handlers
+                    Dim handler = pair.Item2
+                    pair.Item1.Post(Sub(state) handler(Me, New BackgroundTransferEventArgs(Me)), Nothing)
+                Next
+            End SyncLock
+        End Sub
 
         ''' <summary>The service keeps the request; the app's object only lets go of it.</summary>
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
 
-        Friend Sub ChangeStatus(status As TransferStatus)
-            TransferStatus = status
-            RaiseEvent TransferStatusChanged(Me, New BackgroundTransferEventArgs(Me))
-        End Sub
-
-        Friend Sub ChangeProgress(received As Long, total As Long)
-            BytesReceived = received
-            TotalBytesToReceive = total
-            RaiseEvent TransferProgressChanged(Me, New BackgroundTransferEventArgs(Me))
-        End Sub
+        ''' <summary>Downloads the address into the store, on a background thread.</summary>
+        Friend Async Function Transfer(client As HttpClient) As Task
+            TransferStatus = TransferStatus.Transferring
+            RaiseEvent TransferStatusChanged(Me, Nothing)
+            Try
+                Using response = Await client.SendAsync(New HttpRequestMessage(New HttpMethod(Method), RequestUri), HttpCompletionOption.ResponseHeadersRead),
+                      body = Await response.Content.ReadAsStreamAsync(),
+                      store = IsolatedStorageFile.GetUserStoreForApplication(),
+                      file = store.CreateFile(DownloadLocation.OriginalString)
+                    StatusCode = response.StatusCode
+                    TotalBytesToReceive = If(response.Content.Headers.ContentLength, -1L)
+                    Dim buffer(8191) As Byte, count As Integer = Await body.ReadAsync(buffer, 0, buffer.Length)
+                    While count > 0
+                        file.Write(buffer, 0, count)
+                        BytesReceived += count
+                        RaiseEvent TransferProgressChanged(Me, Nothing)
+                        count = Await body.ReadAsync(buffer, 0, buffer.Length)
+                    End While
+                End Using
+            Catch ex As Exception
+                TransferError = ex
+            End Try
+            TransferStatus = TransferStatus.Completed
+            RaiseEvent TransferStatusChanged(Me, Nothing)
+        End Function
     End Class
 
     Public NotInheritable Class BackgroundTransferService
@@ -77,39 +134,15 @@ Namespace Microsoft.Phone.BackgroundTransfer
             If Not _requests.Remove(request) Then Throw New InvalidOperationException("The request is not in the queue.")
         End Sub
 
+        ''' <summary>Queues the request; its download starts after the work that added it.</summary>
         Public Shared Sub Add(request As BackgroundTransferRequest)
             _requests.Add(request)
             Dim dispatcher As Dispatcher = Dispatcher.Current
             dispatcher.OperationStarted()
-            Task.Run(Async Function()
-                         dispatcher.Post(Sub(state) request.ChangeStatus(TransferStatus.Transferring), Nothing)
-                         Dim statusCode As Long, transferError As Exception = Nothing
-                         Try
-                             Using response = Await _client.SendAsync(New HttpRequestMessage(New HttpMethod(request.Method), request.RequestUri), HttpCompletionOption.ResponseHeadersRead),
-                                   body = Await response.Content.ReadAsStreamAsync(),
-                                   store = IsolatedStorageFile.GetUserStoreForApplication(),
-                                   file = store.CreateFile(request.DownloadLocation.OriginalString)
-                                 statusCode = response.StatusCode
-                                 Dim total As Long = If(response.Content.Headers.ContentLength, -1L), received As Long = 0
-                                 Dim buffer(8191) As Byte, count As Integer = Await body.ReadAsync(buffer, 0, buffer.Length)
-                                 While count > 0
-                                     file.Write(buffer, 0, count)
-                                     received += count
-                                     Dim soFar As Long = received
-                                     dispatcher.Post(Sub(state) request.ChangeProgress(soFar, total), Nothing)
-                                     count = Await body.ReadAsync(buffer, 0, buffer.Length)
-                                 End While
-                             End Using
-                         Catch ex As Exception
-                             transferError = ex
-                         End Try
-                         dispatcher.Post(Sub(state)
-                                             request.StatusCode = statusCode
-                                             request.TransferError = transferError
-                                             request.ChangeStatus(TransferStatus.Completed)
-                                         End Sub, Nothing)
-                         dispatcher.OperationCompleted()
-                     End Function)
+            dispatcher.Post(Sub(state) Task.Run(Async Function()
+                                                    Await request.Transfer(_client)
+                                                    dispatcher.OperationCompleted()
+                                                End Function), Nothing)
         End Sub
     End Class
 

@@ -13,7 +13,7 @@ Imports Microsoft.Phone.Shell
 
 Module Program
     ' How long the work of one touch may take, in seconds.
-    Private Const WorkLimit As Double = 15
+    Private Const WorkLimit As Double = 10
     Private App As BingFlashCardVB.App
     Private Dispatcher As Dispatcher
 
@@ -47,6 +47,10 @@ Module Program
     Private Sub Start(address As String)
         If App IsNot Nothing Then CloseApp()
         Dispatcher = New Dispatcher
+        ' As on the phone, the store has the folder for tile images from the start.
+        Using store = IsolatedStorageFile.GetUserStoreForApplication()
+            store.CreateDirectory("Shared/ShellContent")
+        End Using
         UIElement.FocusedElement = Nothing
         App = New BingFlashCardVB.App
         Console.WriteLine("[Phone] starts the app at " & address)
