@@ -74,9 +74,13 @@ Namespace System.Windows.Media.Imaging
     End Class
 
     Public Module Extensions
-        ''' <summary>Writes a blank placeholder image of the given size.</summary>
+        ''' <summary>Writes a blank placeholder JPEG of the given size, through SkiaSharp.</summary>
         <Runtime.CompilerServices.Extension>
         Public Sub SaveJpeg(bitmap As WriteableBitmap, targetStream As Stream, targetWidth As Integer, targetHeight As Integer, orientation As Integer, quality As Integer)
+            Using blank As New SkiaSharp.SKBitmap(targetWidth, targetHeight)
+                blank.Erase(SkiaSharp.SKColors.White)
+                blank.Encode(targetStream, SkiaSharp.SKEncodedImageFormat.Jpeg, quality)
+            End Using
         End Sub
     End Module
 

@@ -32,7 +32,7 @@ Module Program
         Console.OutputEncoding = Text.Encoding.UTF8
         Environment.CurrentDirectory = AppContext.BaseDirectory
         WebRequest.RegisterPrefix("http://", New BufferedRequestCreator)
-        Start(If(args.Length > 0, args(0), "/MainPage.xaml"))
+        Run(Sub() Start(If(args.Length > 0, args(0), "/MainPage.xaml")))
         Do
             Dim line As String = Console.ReadLine()
             If line Is Nothing Then Exit Do
@@ -54,7 +54,7 @@ Module Program
         UIElement.FocusedElement = Nothing
         App = New BingFlashCardVB.App
         Console.WriteLine("[Phone] starts the app at " & address)
-        Run(Sub() App.RootFrame.Navigate(New Uri(address, UriKind.Relative)))
+        App.RootFrame.Navigate(New Uri(address, UriKind.Relative))
     End Sub
 
     Private Sub CloseApp()
