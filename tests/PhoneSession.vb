@@ -9,13 +9,11 @@ Public Class PhoneSession
     Public ReadOnly Home As String = Directory.CreateTempSubdirectory("phone").FullName
     Public ReadOnly Environment As New Dictionary(Of String, String)
 
-    Private Shared ReadOnly Property Host As String
-        Get
-            ' tests/bin/CONFIGURATION/net10.0 -> stubs/PhoneHost/bin/CONFIGURATION/net10.0
-            Dim output As New DirectoryInfo(AppContext.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar))
-            Return Path.Combine(output.Parent.Parent.Parent.Parent.FullName, "stubs", "PhoneHost", "bin", output.Parent.Name, output.Name, "PhoneHost.dll")
-        End Get
-    End Property
+    ''' <summary>A program of stubs/, built beside the tests: tests/bin/CONFIGURATION/net10.0 -> stubs/NAME/bin/CONFIGURATION/net10.0.</summary>
+    Public Shared Function Built(name As String) As String
+        Dim output As New DirectoryInfo(AppContext.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar))
+        Return Path.Combine(output.Parent.Parent.Parent.Parent.FullName, "stubs", name, "bin", output.Parent.Name, output.Name, name & ".dll")
+    End Function
 
     Public Function Run(ParamArray touches As String()) As String
         Return RunAt(Nothing, touches)
@@ -24,7 +22,7 @@ Public Class PhoneSession
     ''' <summary>Starts the app at the address, as a tile does, or at its main page.</summary>
     Public Function RunAt(address As String, ParamArray touches As String()) As String
         Dim start As New ProcessStartInfo("dotnet") With {.RedirectStandardInput = True, .RedirectStandardOutput = True, .RedirectStandardError = True}
-        start.ArgumentList.Add(Host)
+        start.ArgumentList.Add(Built("PhoneHost"))
         If address IsNot Nothing Then start.ArgumentList.Add(address)
         start.Environment("HOME") = Home
         start.Environment.Remove("XDG_DATA_HOME")
