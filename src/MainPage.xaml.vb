@@ -779,6 +779,22 @@ Partial Public Class MainPage
 
     End Sub
     Private Sub AddThisPhraseToCalendar(ByVal p1 As String)
-
+        ' The shown word becomes an all-day event of today in the calendar whose id is p1.
+        Dim liveClient As New LiveConnectClient(App.session)
+        Dim calendarEvent As New Dictionary(Of String, Object)()
+        calendarEvent.Add("name", EngBox.Text)
+        calendarEvent.Add("description", PhoneticBox.Text & vbCrLf & DefiBox.Text)
+        calendarEvent.Add("start_time", DateTime.Today.ToString("s"))
+        calendarEvent.Add("end_time", DateTime.Today.AddDays(1).ToString("s"))
+        calendarEvent.Add("is_all_day_event", True)
+        AddHandler liveClient.PostCompleted, AddressOf PhraseEvent_Added
+        liveClient.PostAsync(p1 & "/events", calendarEvent)
+    End Sub
+    Private Sub PhraseEvent_Added(ByVal sender As Object, ByVal e As LiveOperationCompletedEventArgs)
+        If e.Error Is Nothing Then
+            NotifyUser("已添加到日历", e.Result("name").ToString())
+        Else
+            NotifyUser("An error occured while adding the word", "Please try again later")
+        End If
     End Sub
 End Class

@@ -161,10 +161,9 @@ Module Program
         PrintElement(page.Content)
         If page.ApplicationBar IsNot Nothing Then
             Dim describe = Function(item As ApplicationBarMenuItem) item.Text & If(item.IsEnabled, "", " (disabled)")
-            Console.WriteLine("[app bar] " & String.Join(" | ", page.ApplicationBar.Buttons.Cast(Of ApplicationBarMenuItem)().Select(describe)))
-            If page.ApplicationBar.MenuItems.Count > 0 Then
-                Console.WriteLine("[menu] " & String.Join(" | ", page.ApplicationBar.MenuItems.Cast(Of ApplicationBarMenuItem)().Select(describe)))
-            End If
+            For Each bar In {("[app bar] ", page.ApplicationBar.Buttons), ("[menu] ", page.ApplicationBar.MenuItems)}
+                If bar.Item2.Count > 0 Then Console.WriteLine(bar.Item1 & String.Join(" | ", bar.Item2.Cast(Of ApplicationBarMenuItem)().Select(describe)))
+            Next
         End If
     End Sub
 
@@ -191,7 +190,7 @@ Module Program
                 If Not Double.IsInfinity(visual.MaxHeight) Then shown = "max height " & visual.MaxHeight
             Case TypeOf visual Is ListBox
                 Dim list = CType(visual, ListBox)
-                shown = String.Join("", list.Items.Select(Function(row, i) vbLf & If(i = list.SelectedIndex, "* ", "  ") & i & " " & RowText(row)))
+                shown = String.Join(vbLf, list.Items.Select(Function(row, i) If(i = list.SelectedIndex, "* ", "  ") & i & " " & RowText(row)))
         End Select
         If visual.Opacity < 1 Then shown &= " (opacity " & visual.Opacity.ToString(CultureInfo.InvariantCulture) & ")"
         If shown IsNot Nothing Then
