@@ -11,7 +11,6 @@ Namespace Microsoft.Phone.BackgroundTransfer
     Public Enum TransferStatus
         None
         Transferring
-        Waiting
         Completed
     End Enum
 

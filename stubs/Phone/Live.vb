@@ -12,7 +12,6 @@ Namespace Microsoft.Live
     Public Enum LiveConnectSessionStatus
         Unknown
         Connected
-        NotConnected
     End Enum
 
     Public Class LiveConnectSession
@@ -107,8 +106,9 @@ Namespace Microsoft.Live
             Dim result As New Dictionary(Of String, Object)(body)
             Dim calendar As String = If(path.EndsWith("/events"), path.Substring(0, path.Length - 7), Nothing)
             If path.Equals("me/calendars", StringComparison.OrdinalIgnoreCase) Then
-                result("id") = "calendar." & (Calendars.Count + 1)
-                Calendars.Add(result("id"), New List(Of Object))
+                Dim id As String = "calendar." & (Calendars.Count + 1)
+                result("id") = id
+                Calendars.Add(id, New List(Of Object))
             ElseIf calendar IsNot Nothing AndAlso Calendars.ContainsKey(calendar) Then
                 result("id") = "event." & (Calendars.Values.Sum(Function(events) events.Count) + 1)
                 Calendars(calendar).Add(result)

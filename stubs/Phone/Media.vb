@@ -34,9 +34,6 @@ Namespace System.Windows.Media
 
     Public Enum Stretch
         None
-        Fill
-        Uniform
-        UniformToFill
     End Enum
 
     Public MustInherit Class ImageSource
@@ -55,9 +52,7 @@ Namespace System.Windows.Media.Imaging
     Public Class BitmapImage
         Inherits ImageSource
         Public Sub New(uriSource As Uri)
-            Me.UriSource = uriSource
         End Sub
-        Public Property UriSource As Uri
     End Class
 
     ''' <summary>The renderer is not rebuilt: Render and Invalidate draw nothing.</summary>

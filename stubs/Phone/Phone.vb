@@ -22,9 +22,7 @@ Namespace Microsoft.Phone.Controls
         Portrait = 1
         Landscape = 2
         PortraitUp = 5
-        PortraitDown = 9
         LandscapeLeft = 18
-        LandscapeRight = 34
     End Enum
 
     Public Class OrientationChangedEventArgs
@@ -104,9 +102,6 @@ Namespace System.Windows.Navigation
     Public Enum NavigationMode
         [New]
         Back
-        Forward
-        Refresh
-        Reset
     End Enum
 
     Public Class NavigationEventArgs
@@ -171,8 +166,6 @@ Namespace Microsoft.Phone.Shell
     Public Class ApplicationBar
         Public ReadOnly Property Buttons As New List(Of Object)
         Public ReadOnly Property MenuItems As New List(Of Object)
-        Public Property IsVisible As Boolean = True
-        Public Property IsMenuEnabled As Boolean = True
     End Class
 
     Public Class ApplicationBarMenuItem

@@ -9,7 +9,7 @@ Namespace System.Windows.Threading
     Public Class Dispatcher
         Inherits SynchronizationContext
 
-        Public Shared Property Current As Dispatcher
+        Public Shared Shadows Property Current As Dispatcher
         Private ReadOnly _work As New Queue(Of Action)
         Private ReadOnly _signal As New AutoResetEvent(False)
         Private _running As Integer

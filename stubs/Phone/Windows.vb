@@ -29,7 +29,6 @@ Namespace System.Windows
     End Enum
 
     Public Enum MessageBoxResult
-        None = 0
         OK = 1
         Cancel = 2
     End Enum
@@ -79,7 +78,6 @@ Namespace System.Windows
     Public Class UIElement
         Public Property Visibility As Visibility = Visibility.Visible
         Public Property Opacity As Double = 1
-        Public Property IsHitTestVisible As Boolean = True
         Public Event Tap As EventHandler(Of GestureEventArgs)
         Public Event ManipulationStarted As EventHandler(Of ManipulationStartedEventArgs)
         Public Event ManipulationCompleted As EventHandler(Of ManipulationCompletedEventArgs)

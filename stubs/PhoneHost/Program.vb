@@ -104,12 +104,14 @@ Module Program
         Dim page As PhoneApplicationPage = CurrentPage
         Dim nameAndValue As String() = argument.Split(" "c, 2)
         Dim element As Object = page.FindName(nameAndValue(0))
+        Dim barItems = If(page.ApplicationBar?.Buttons.Concat(page.ApplicationBar.MenuItems), {}).Cast(Of ApplicationBarMenuItem)()
+        If element Is Nothing AndAlso {"tap", "type", "slide", "select", "toggle"}.Contains(verb) AndAlso Not (verb = "tap" AndAlso barItems.Any(Function(i) i.Text = argument)) Then
+            Console.WriteLine("[Phone] nothing on this page is called " & nameAndValue(0))
+            Return
+        End If
         Select Case verb
             Case "tap"
-                Dim item As ApplicationBarMenuItem = Nothing
-                If page.ApplicationBar IsNot Nothing Then
-                    item = page.ApplicationBar.Buttons.Concat(page.ApplicationBar.MenuItems).Cast(Of ApplicationBarMenuItem)().FirstOrDefault(Function(i) i.Text = argument)
-                End If
+                Dim item As ApplicationBarMenuItem = barItems.FirstOrDefault(Function(i) i.Text = argument)
                 If item IsNot Nothing Then
                     If item.IsEnabled Then item.RaiseClick() Else Console.WriteLine("[Phone] " & argument & " is disabled")
                 ElseIf TypeOf element Is Button Then
