@@ -16,14 +16,8 @@ Public Class PhoneSession
     End Function
 
     Public Function Run(ParamArray touches As String()) As String
-        Return RunAt(Nothing, touches)
-    End Function
-
-    ''' <summary>Starts the app at the address, as a tile does, or at its main page.</summary>
-    Public Function RunAt(address As String, ParamArray touches As String()) As String
         Dim start As New ProcessStartInfo("dotnet") With {.RedirectStandardInput = True, .RedirectStandardOutput = True, .RedirectStandardError = True}
         start.ArgumentList.Add(Built("PhoneHost"))
-        If address IsNot Nothing Then start.ArgumentList.Add(address)
         start.Environment("HOME") = Home
         start.Environment.Remove("XDG_DATA_HOME")
         For Each pair In Environment

@@ -28,10 +28,6 @@ Namespace System.Windows.Threading
             _signal.Set()
         End Sub
 
-        Public Overrides Function CreateCopy() As SynchronizationContext
-            Return Me
-        End Function
-
         Public Overrides Sub OperationStarted()
             Interlocked.Increment(_running)
         End Sub
