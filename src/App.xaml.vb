@@ -7,8 +7,8 @@ Partial Public Class App
 
     ' The Live session that MainPage (calendar) and Skydrive share; Nothing until the user signs in.
     Public Shared session As LiveConnectSession
-    ' The id of the drive folder being browsed, or of the file being downloaded.
-    Public Shared UploadDestination As String
+    ' The id of the drive folder being browsed (the root at first), or of the file being downloaded.
+    Public Shared UploadDestination As String = "me/skydrive"
 
     ' The root frame of the phone application.
     Public Property RootFrame As PhoneApplicationFrame

@@ -32,6 +32,17 @@ Public Class DriveTests
     End Sub
 
     <Fact>
+    Public Sub BeforeAnyFolderIsOpenedRefreshAndReopeningListTheRoot()
+        Dim printed As String = Phone.Run("tap 添加到日历", "tap 设置", "tap Skydrive", "tap 刷新", "back", "tap Skydrive")
+        Dim screens As String() = PhoneSession.Screens(printed)
+        Dim root As String = "SkydriveFolders:   0 Lists" & vbLf & New String(" "c, 17) & "  1 Photos" & vbLf & New String(" "c, 17) & "  2 notes.txt"
+        Assert.Equal(1, printed.Split("[Live] sign-in").Length - 1)
+        Assert.Contains(root, screens(3))
+        Assert.Contains(root, screens(4))
+        Assert.Contains(root, screens(6))
+    End Sub
+
+    <Fact>
     Public Sub SelectingAFileHighlightsItAlone()
         Dim screens As String() = PhoneSession.Screens(Phone.Run("tap 设置", "tap Skydrive", "select SkydriveFolders 0", "select SkydriveFolders 1", "select SkydriveFolders 0"))
         Assert.Contains("  0 readme.txt" & vbLf & New String(" "c, 17) & "* 1 words.xml (#FF094AB2)", screens(4))
