@@ -7,7 +7,7 @@ Partial Public Class App
 
     ' The Live session that MainPage (calendar) and Skydrive share; Nothing until the user signs in.
     Public Shared session As LiveConnectSession
-    ' The id of the drive folder being browsed (the root at first), or of the file being downloaded.
+    ' The id of the drive folder being browsed (the root at first).
     Public Shared UploadDestination As String = "me/skydrive"
 
     ' The root frame of the phone application.

@@ -29,9 +29,10 @@ Partial Public Class ImportPage
         LoadIP()
     End Sub
     Private Sub StartImport_Click(sender As Object, e As EventArgs)
-        ' This only disposes earlier request objects and re-reads the list. Transfers already
-        ' queued stay in the service.
+        ' This disposes earlier request objects and re-reads the list; transfers still queued from
+        ' an earlier import are then removed, so the new one can take the same download location.
         ClearDownloadQ()
+        InitialTansferStatusCheck()
         ' Moves focus off the IP and port boxes before the request starts.
         DownloadProgress.Focus()
         Using store = IsolatedStorageFile.GetUserStoreForApplication()
@@ -122,6 +123,8 @@ Partial Public Class ImportPage
                     ' queue.
                     RemoveTransferRequest(transfer.RequestId)
                     Dim reason = transfer.TransferError
+                    ' The user is told of the failure, with the server's status code or the transfer's error.
+                    InfoBox.Text &= vbCrLf & vbCrLf & "导入生词本失败。" & If(reason Is Nothing, "HTTP " & transfer.StatusCode, reason.Message)
                 End If
 
         End Select
@@ -279,6 +282,7 @@ Partial Public Class ImportPage
     Private Sub WC_openreadCompleted(sender As Object, e As OpenReadCompletedEventArgs)
         If e.Error Is Nothing Then '如果没有连接错误
             InfoBox.Text &= vbCrLf & "设备与电脑之间连接正常！正在导入..."
+            e.Result.Close()
 
             Dim FileUri As String = "http://" + IP1.Text.ToString.Trim(" ") + "." + IP2.Text.ToString.Trim(" ") + "." + IP3.Text.ToString.Trim(" ") + "." + IP4.Text.ToString.Trim(" ") + ":" + Port.Text.ToString.Trim(" ") + "/abc.xml" '获得Uri
             ' The address is saved only after the server answered the probe, so an unreachable
@@ -336,6 +340,7 @@ Partial Public Class ImportPage
     Private Sub WC2_openreadCompleted(sender As Object, e As OpenReadCompletedEventArgs)
         If e.Error Is Nothing Then '如果没有连接错误
             InfoBox.Text &= vbCrLf & "设备与电脑之间连接正常!"
+            e.Result.Close()
 
         Else '如果连接失败
 

@@ -210,8 +210,8 @@ Partial Public Class MainPage
         If DelayShow = True Then
             DefiBox.Opacity = 0.1
             Timer2.Interval = New TimeSpan(0, 0, 1)
-            ' Each call adds another Tick handler. Because timer2_ticked only stops the timer and
-            ' restores opacity, the extra copies just repeat that work.
+            ' The handler is removed before it is added so each card attaches timer2_ticked once.
+            RemoveHandler Timer2.Tick, AddressOf timer2_ticked
             AddHandler Timer2.Tick, AddressOf timer2_ticked
             Timer2.Start()
         End If
@@ -228,12 +228,13 @@ Partial Public Class MainPage
             SaveCurrentWord()
 
             If AutoSpeak Then
-                Dim IsoStore As IsolatedStorageFile = IsolatedStorageFile.GetUserStoreForApplication
-                ' Automatic speech only plays audio already downloaded. It never starts a
-                ' download.
-                If IsoStore.FileExists("/audio/" & p.Eng & ".mp3") Then
-                    PlayAudio(p.Eng)
-                End If
+                Using IsoStore As IsolatedStorageFile = IsolatedStorageFile.GetUserStoreForApplication
+                    ' Automatic speech only plays audio already downloaded. It never starts a
+                    ' download.
+                    If IsoStore.FileExists("/audio/" & p.Eng & ".mp3") Then
+                        PlayAudio(p.Eng)
+                    End If
+                End Using
             End If
         End If
     End Sub
@@ -365,7 +366,10 @@ Partial Public Class MainPage
     End Sub
     Private Sub DownloadAndSpeakIt()
         If System.Net.NetworkInformation.NetworkInterface.GetIsNetworkAvailable Then
-            Dim p As Phrase = ListOfPhrases(CurrentIndex)
+            Dim p As Phrase = ListOfPhrases.ElementAtOrDefault(CurrentIndex)
+            ' The shown word may not be the list's word at CurrentIndex (a tile's word that is not in
+            ' the list, or a word just deleted); it is then looked up on the dictionary page.
+            If p Is Nothing OrElse p.Eng <> EngBox.Text Then p = New Phrase With {.Eng = EngBox.Text, .AudioTag = "NONE"}
             ' The word is kept in a field because the asynchronous completion handlers need it
             ' later as the audio file name.
             PhraseToDownload = p.Eng
@@ -382,6 +386,8 @@ Partial Public Class MainPage
             End If
         Else
             PhoneticBox.Text = "获取新的发音需要联网"
+            Dim SpeakBtn As ApplicationBarIconButton = ApplicationBar.Buttons(3)
+            SpeakBtn.IsEnabled = True
         End If
     End Sub
 
@@ -389,31 +395,35 @@ Partial Public Class MainPage
         Dim AudioLink As String = "http://media.engkoo.com:8129/en-uk/"
         If e.Error Is Nothing Then
             Dim tmp As String = e.Result
-            ' The 11 skips the 9 characters of "data-hmp3" plus the =" that follows. If the marker
-            ' is absent, IndexOf returns -1 and reading starts at offset 10.
-            Dim startIdx As Integer = tmp.IndexOf("data-hmp3") + 11
-            Dim idString As String = tmp.Substring(startIdx, 32)
+            Try
+                ' The 11 skips the 9 characters of "data-hmp3" plus the =" that follows. If the
+                ' marker is absent, IndexOf returns -1 and reading starts at offset 10.
+                Dim startIdx As Integer = tmp.IndexOf("data-hmp3") + 11
+                Dim idString As String = tmp.Substring(startIdx, 32)
 
-            AudioLink = AudioLink & idString & ".mp3"
+                AudioLink = AudioLink & idString & ".mp3"
 
-            ' The 7 skips value=" including the quote. For the text value="apple" />, reading
-            ' starts at the a, and "/>" minus 2 lands on the closing quote, so the length is 5 and
-            ' the result is "apple".
-            Dim valueidx As Integer = tmp.LastIndexOf("value=") + 7
-            Dim midx As Integer = tmp.IndexOf("/>", valueidx) - 2
-            Dim tlen As Integer = midx - valueidx
-            ' The word as written on the dictionary page replaces the list's word. It becomes the
-            ' file name the audio is saved under.
-            PhraseToDownload = tmp.Substring(valueidx, tlen)
+                ' The 7 skips value=" including the quote. For the text value="apple" />, reading
+                ' starts at the a, and "/>" minus 2 lands on the closing quote, so the length is 5
+                ' and the result is "apple".
+                Dim valueidx As Integer = tmp.LastIndexOf("value=") + 7
+                Dim midx As Integer = tmp.IndexOf("/>", valueidx) - 2
+                Dim tlen As Integer = midx - valueidx
+                ' The word as written on the dictionary page replaces the list's word. It becomes
+                ' the file name the audio is saved under.
+                PhraseToDownload = tmp.Substring(valueidx, tlen)
 
-            DownloadAudio(AudioLink)
-        Else
-            ProgressBar1.IsIndeterminate = False
-            PhoneticBox.Text = "这个音频可能不存在"
-            Dim SpeakBtn As ApplicationBarIconButton = ApplicationBar.Buttons(3)
-            SpeakBtn.IsEnabled = True
-            Return
+                DownloadAudio(AudioLink)
+                Return
+            Catch ex As ArgumentOutOfRangeException
+                ' A page without these markers, as for a word the dictionary lacks, has no audio;
+                ' that is told below, as a failed request is.
+            End Try
         End If
+        ProgressBar1.IsIndeterminate = False
+        PhoneticBox.Text = "这个音频可能不存在"
+        Dim SpeakBtn As ApplicationBarIconButton = ApplicationBar.Buttons(3)
+        SpeakBtn.IsEnabled = True
     End Sub
     Private Sub ShowNext()
         If CurrentIndex < ListOfPhrases.Count - 1 Then
@@ -474,7 +484,12 @@ Partial Public Class MainPage
                                   FileMode.Open, FileAccess.Read)
 
 
-                MediaElement1.SetSource(isoFileStream)
+                ' The media element reads its source after this call returns, so it gets a copy
+                ' that stays open once the file is closed here.
+                Dim audio As New MemoryStream
+                isoFileStream.CopyTo(audio)
+                audio.Position = 0
+                MediaElement1.SetSource(audio)
                 MediaElement1.Play()
 
             End Using
@@ -520,7 +535,7 @@ Partial Public Class MainPage
 
     End Sub
     Private Sub CreateTile(ByVal Phrase As String)
-        Dim phraseTile = ShellTile.ActiveTiles.FirstOrDefault(Function(x) x.NavigationUri.ToString().Contains("?q=" & Phrase))
+        Dim phraseTile = ShellTile.ActiveTiles.FirstOrDefault(Function(x) x.NavigationUri.ToString().EndsWith("?q=" & Phrase))
 
         If phraseTile Is Nothing Then
             PinThisPhrase(Phrase)
@@ -557,10 +572,10 @@ Partial Public Class MainPage
         End If
     End Sub
     Private Sub ShowARandomWord()
-        Dim upper As Integer = ListOfPhrases.Count - 1
+        Dim upper As Integer = ListOfPhrases.Count
         Dim Rnd As New Random
-        ' Random.Next excludes its upper bound. With one word it returns 0; with an empty list
-        ' upper is -1 and Next throws.
+        ' Random.Next excludes its upper bound, so any word can be picked. With an empty list it
+        ' returns 0, which ShowPhrase ignores.
         Dim SelIndex As Integer = Rnd.Next(0, upper).ToString("N0")
         ShowPhrase(SelIndex)
         CurrentIndex = SelIndex
@@ -713,9 +728,9 @@ Partial Public Class MainPage
         Using myIsoStor As IsolatedStorageFile = IsolatedStorageFile.GetUserStoreForApplication()
             Dim DeleteList As String() = myIsoStor.GetFileNames("Shared/ShellContent/*")
             For Each DeleteFile As String In DeleteList
-                ' Only the list of tile file names is lowercased. A file is kept only if its name,
-                ' as returned, appears inside that lowercase text.
-                If Not ApplicationTilesInfo.ToLowerInvariant.Contains(DeleteFile) Then
+                ' Both the list of tile file names and the file name are lowercased. A file is kept
+                ' only if its name appears inside that text.
+                If Not ApplicationTilesInfo.ToLowerInvariant.Contains(DeleteFile.ToLowerInvariant) Then
                     myIsoStor.DeleteFile("/Shared/ShellContent/" & DeleteFile)
 
                 End If

@@ -76,6 +76,8 @@ Partial Public Class Skydrive
                 sp.Children.Add(itemname)
                 SkydriveFolders.Items.Add(sp)
             Next
+        Else
+            NotifyUser("Skydrive 加载失败", e.Error.Message)
         End If
     End Sub
 
@@ -139,7 +141,7 @@ Partial Public Class Skydrive
         Select Case thumbnail
             Case "folder"
                 _brush.ImageSource = New BitmapImage(New Uri("Images/folder.png", UriKind.Relative))
-            Case "album", "uploadsalbum"
+            Case "album", "uploadalbum"
                 _brush.ImageSource = New BitmapImage(New Uri("Images/album.png", UriKind.Relative))
             Case Else
                 _brush.ImageSource = New BitmapImage(New Uri("Images/file.png", UriKind.Relative))
@@ -235,12 +237,12 @@ Partial Public Class Skydrive
                     ' ignored without any message.
                     If (item_name.Substring(item_name.LastIndexOf(".") + 1).ToLowerInvariant() = "xml") Then
 
-                        ' App.UploadDestination now holds the file id, not a folder id.
-                        App.UploadDestination = returneditem("id").ToString()
+                        ' App.UploadDestination keeps the folder's id, for refresh and for coming back.
+                        Dim file_id As String = returneditem("id").ToString()
                         If App.session IsNot Nothing Then
                             Dim client As New LiveConnectClient(App.session)
                             AddHandler client.DownloadCompleted, AddressOf DownloadCompleted
-                            client.DownloadAsync(App.UploadDestination + "/content?suppress_redirects=true ")
+                            client.DownloadAsync(file_id + "/content?suppress_redirects=true ")
                             progressbar1.IsIndeterminate = True
                         End If
                     End If
@@ -254,9 +256,17 @@ Partial Public Class Skydrive
     Private Sub DownloadCompleted(sender As Object, e As LiveDownloadCompletedEventArgs)
         progressbar1.IsIndeterminate = False
         If e.Result IsNot Nothing Then
-            ' The download is parsed before anything local is touched. If parsing throws, the
-            ' existing abc.xml is left unchanged.
-            Dim xdoc As XDocument = XDocument.Load(e.Result)
+            ' The download is parsed before anything local is touched. A file that is not
+            ' well-formed XML is reported and the existing abc.xml is left unchanged.
+            Dim xdoc As XDocument
+            Try
+                xdoc = XDocument.Load(e.Result)
+            Catch ex As Xml.XmlException
+                NotifyUser("生词本不是有效的XML文件", ex.Message)
+                Return
+            Finally
+                e.Result.Dispose()
+            End Try
             Using myiso As IO.IsolatedStorage.IsolatedStorageFile = IO.IsolatedStorage.IsolatedStorageFile.GetUserStoreForApplication()
 
                 ' Each download replaces the one local word list, abc.xml.

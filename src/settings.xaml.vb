@@ -91,6 +91,7 @@ Partial Public Class settings
             appSettings.Save()
         Else
             appSettings("AutoPlayInterval") = Slider1.Value.ToString("N0")
+            appSettings.Save()
         End If
     End Sub
 

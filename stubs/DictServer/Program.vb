@@ -2,7 +2,8 @@
 ' on 127.0.0.1 and the app reaches it as its HTTP proxy. It holds a folder of WORD.mp3 files:
 ' for the dictionary page (?view=touch&q=WORD) of a word it holds it answers a page with the word's
 ' media id and the word, written as the app reads them; for /en-uk/ID.mp3 it answers the bytes of
-' that word's file; anything else is 404.
+' that word's file; for the page of a word it lacks, as the dictionary does, a page with neither;
+' anything else is 404.
 '
 '     dotnet run --project stubs/DictServer -- FOLDER [PORT]
 Imports System.IO
@@ -43,6 +44,8 @@ Module Program
             Dim body As Byte() = Nothing
             If address.AbsolutePath = "/" AndAlso query("view") = "touch" AndAlso words.Contains(query("q")) Then
                 body = Encoding.UTF8.GetBytes($"<html><body><a class=""sound"" data-hmp3=""{MediaId(query("q"))}""></a><input type=""hidden"" name=""q"" value=""{query("q")}"" /></body></html>")
+            ElseIf address.AbsolutePath = "/" AndAlso query("view") = "touch" Then
+                body = Encoding.UTF8.GetBytes($"<html><body><p>{HttpUtility.HtmlEncode(query("q"))}: no result</p></body></html>")
             ElseIf address.AbsolutePath.StartsWith("/en-uk/") AndAlso address.AbsolutePath.EndsWith(".mp3") Then
                 Dim word As String = words.FirstOrDefault(Function(w) MediaId(w) = Path.GetFileNameWithoutExtension(address.AbsolutePath))
                 If word IsNot Nothing Then body = File.ReadAllBytes(Path.Combine(folder, word & ".mp3"))

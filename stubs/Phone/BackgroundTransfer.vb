@@ -1,5 +1,6 @@
 ' Stand-in for the phone's background transfer service: Add downloads the request's address over
-' HTTP in the background into the isolated-store path that DownloadLocation names. The request's
+' HTTP in the background into the isolated-store path that DownloadLocation names, and refuses a
+' request whose DownloadLocation a queued one has; Remove cancels the download. The request's
 ' state follows the download; its events run on the dispatcher of the app that handles them.
 Imports System.Collections.Generic
 Imports System.IO.IsolatedStorage
@@ -26,6 +27,7 @@ Namespace Microsoft.Phone.BackgroundTransfer
         Implements IDisposable
         Private ReadOnly _statusHandlers As New List(Of (Dispatcher, EventHandler(Of BackgroundTransferEventArgs)))
         Private ReadOnly _progressHandlers As New List(Of (Dispatcher, EventHandler(Of BackgroundTransferEventArgs)))
+        Friend ReadOnly Cancel As New Threading.CancellationTokenSource
 
         Public Sub New(requestUri As Uri)
             Me.RequestUri = requestUri
@@ -93,20 +95,22 @@ Namespace Microsoft.Phone.BackgroundTransfer
             TransferStatus = TransferStatus.Transferring
             RaiseEvent TransferStatusChanged(Me, Nothing)
             Try
-                Using response = Await client.SendAsync(New HttpRequestMessage(New HttpMethod(Method), RequestUri), HttpCompletionOption.ResponseHeadersRead),
+                Using response = Await client.SendAsync(New HttpRequestMessage(New HttpMethod(Method), RequestUri), HttpCompletionOption.ResponseHeadersRead, Cancel.Token),
                       body = Await response.Content.ReadAsStreamAsync(),
                       store = IsolatedStorageFile.GetUserStoreForApplication(),
                       file = store.CreateFile(DownloadLocation.OriginalString)
                     StatusCode = response.StatusCode
                     TotalBytesToReceive = If(response.Content.Headers.ContentLength, -1L)
-                    Dim buffer(8191) As Byte, count As Integer = Await body.ReadAsync(buffer, 0, buffer.Length)
+                    Dim buffer(8191) As Byte, count As Integer = Await body.ReadAsync(buffer, 0, buffer.Length, Cancel.Token)
                     While count > 0
                         file.Write(buffer, 0, count)
                         BytesReceived += count
                         RaiseEvent TransferProgressChanged(Me, Nothing)
-                        count = Await body.ReadAsync(buffer, 0, buffer.Length)
+                        count = Await body.ReadAsync(buffer, 0, buffer.Length, Cancel.Token)
                     End While
                 End Using
+            Catch ex As OperationCanceledException When Cancel.IsCancellationRequested
+                Return
             Catch ex As Exception
                 TransferError = ex
             End Try
@@ -131,10 +135,12 @@ Namespace Microsoft.Phone.BackgroundTransfer
 
         Public Shared Sub Remove(request As BackgroundTransferRequest)
             If Not _requests.Remove(request) Then Throw New InvalidOperationException("The request is not in the queue.")
+            request.Cancel.Cancel()
         End Sub
 
         ''' <summary>Queues the request; its download starts after the work that added it.</summary>
         Public Shared Sub Add(request As BackgroundTransferRequest)
+            If _requests.Exists(Function(r) r.DownloadLocation = request.DownloadLocation) Then Throw New InvalidOperationException("A request with the same DownloadLocation is already queued.")
             _requests.Add(request)
             Dim dispatcher As Dispatcher = Dispatcher.Current
             dispatcher.OperationStarted()

@@ -147,21 +147,32 @@ Namespace System.Windows.Controls
         End Property
     End Class
 
-    ''' <summary>The phone's media player is not rebuilt: Play prints what it would play.</summary>
+    ''' <summary>
+    ''' The phone's media player is not rebuilt: Play prints what it would play. As on the phone, the
+    ''' source is read after the call returns, on the dispatcher; a closed source fails to play.
+    ''' </summary>
     Public Class MediaElement
         Inherits FrameworkElement
-        Private _source As Byte()
+        Private _source As Stream
         Public Property AutoPlay As Boolean = True
 
         Public Sub SetSource(stream As Stream)
-            Using copy As New MemoryStream
-                stream.CopyTo(copy)
-                _source = copy.ToArray()
-            End Using
+            _source = stream
         End Sub
 
         Public Sub Play()
-            Console.WriteLine("[MediaElement] plays " & _source.Length & " bytes")
+            Dim source As Stream = _source
+            Threading.Dispatcher.Current.Post(
+                Sub(state)
+                    If Not source.CanRead Then
+                        Console.WriteLine("[MediaElement] fails: its source is closed")
+                        Return
+                    End If
+                    Using copy As New MemoryStream
+                        source.CopyTo(copy)
+                        Console.WriteLine("[MediaElement] plays " & copy.Length & " bytes")
+                    End Using
+                End Sub, Nothing)
         End Sub
     End Class
 
