@@ -26,6 +26,17 @@ Public Class CardTests
     End Sub
 
     <Fact>
+    Public Sub AFirstLaunchOnAnEmptyListShowsNoCard()
+        Dim phone As New PhoneSession
+        phone.Run()
+        File.WriteAllText(Path.Combine(phone.Store, "abc.xml"), "<FCVocaPhraseList />")
+        File.Delete(Path.Combine(phone.Store, "__ApplicationSettings"))
+        Dim printed As String = phone.Run("tap 下一个")
+        Assert.DoesNotContain("crashed", printed)
+        Assert.DoesNotContain("EngBox", printed)
+    End Sub
+
+    <Fact>
     Public Sub PreviousAndNextWrapAtBothEnds()
         Dim screens As String() = PhoneSession.Screens(New PhoneSession().Run("slide WordSlider 1", "tap 上一个", "tap 下一个", "tap 下一个"))
         Assert.Contains("EngBox: eager", screens(3))

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>The Skydrive page on a drive folder (LIVE_DRIVE) holding Lists/readme.txt, Lists/words.xml, Photos/ and notes.txt.</summary>
+''' <summary>The Skydrive page on a drive folder (LIVE_DRIVE) holding Lists/readme.txt, Lists/words.xml, Lists/wrong.xml (not well-formed), Photos/ and notes.txt.</summary>
 Public Class DriveTests
     Private Const List As String = "<FCVocaPhraseList><Phrases><Eng>yearn</Eng><Phonetic>[jɜːn]</Phonetic><Defi>v. 渴望</Defi><Date>2013-01-02</Date><Audio></Audio></Phrases></FCVocaPhraseList>"
     Private ReadOnly Phone As New PhoneSession
@@ -12,6 +12,7 @@ Public Class DriveTests
         Directory.CreateDirectory(Path.Combine(drive, "Photos"))
         File.WriteAllText(Path.Combine(drive, "Lists", "readme.txt"), "")
         File.WriteAllText(Path.Combine(drive, "Lists", "words.xml"), List)
+        File.WriteAllText(Path.Combine(drive, "Lists", "wrong.xml"), List.Substring(0, 40))
         File.WriteAllText(Path.Combine(drive, "notes.txt"), "")
         Phone.Environment("LIVE_DRIVE") = drive
     End Sub
@@ -52,10 +53,12 @@ Public Class DriveTests
     <Fact>
     Public Sub DownloadReplacesTheListWithTheSelectedXmlFile()
         Dim printed As String = Phone.Run("tap 设置", "tap Skydrive", "tap 下载", "select SkydriveFolders 0", "select SkydriveFolders 0", "tap 下载",
-                                          "select SkydriveFolders 1", "tap 下载", "back", "back", "tap 下一个")
+                                          "select SkydriveFolders 2", "tap 下载", "select SkydriveFolders 1", "tap 下载", "tap 刷新", "back", "back", "tap 下一个")
         Assert.Contains("> tap 下载" & vbLf & "[Toast] 请先选中要下载的生词本文件", printed)
-        Assert.Equal(1, printed.Split("[Live] DOWNLOAD").Length - 1)
+        Assert.Equal(2, printed.Split("[Live] DOWNLOAD").Length - 1)
+        Assert.Contains("[Toast] 生词本不是有效的XML文件", printed)
         Assert.Contains("[Toast] 生词本已经成功下载", printed)
+        Assert.Contains("[Live] GET folder.Lists/files -> readme.txt, words.xml", printed.Split("> tap 刷新")(1))
         Assert.Contains("<Eng>yearn</Eng>", File.ReadAllText(Path.Combine(Phone.Store, "abc.xml")))
         Assert.Contains("EngBox: yearn", PhoneSession.Screens(printed).Last())
     End Sub

@@ -87,6 +87,7 @@ Public Class ImportTests
             Dim printed As String = phone.Run(Address(port).Concat({"tap 导入", "back", "back", "tap 下一个"}).ToArray())
             Assert.Contains("设备与电脑之间连接正常！正在导入...", printed)
             Assert.DoesNotContain("新的生词本已经导入", printed)
+            Assert.Contains("导入生词本失败。HTTP 404", printed)
             Assert.Contains("DateBox: 共5", PhoneSession.Screens(printed).Last())
             Assert.False(File.Exists(Path.Combine(phone.Store, "abc.xml")))
         Finally
@@ -103,25 +104,31 @@ Public Class ImportTests
         Assert.Contains("Port: [80]", PhoneSession.Screens(printed).Last())
     End Sub
 
+    ''' <summary>A server on 127.0.0.1 that answers its connections in turn with abc.xml, each after its delay in milliseconds; stop it with Stop.</summary>
+    Private Shared Function ServeSlowly(ParamArray delays As Integer()) As TcpListener
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Task.Run(Sub()
+                     For Each delay In delays
+                         Using client = listener.AcceptTcpClient(), stream = client.GetStream()
+                             Dim request As New StreamReader(stream)
+                             While request.ReadLine() <> ""
+                             End While
+                             Thread.Sleep(delay)
+                             Dim body As Byte() = Text.Encoding.UTF8.GetBytes(List)
+                             Dim head As Byte() = Text.Encoding.ASCII.GetBytes($"HTTP/1.0 200 OK{vbCrLf}Content-Length: {body.Length}{vbCrLf}Connection: close{vbCrLf}{vbCrLf}")
+                             stream.Write(head.Concat(body).ToArray())
+                         End Using
+                     Next
+                 End Sub)
+        Return listener
+    End Function
+
     <Fact>
     Public Sub MainPageMovesATransferThatOutlivedTheImportPage()
         ' The server answers the connection test at once but sends abc.xml only after 12 seconds, past
         ' the 10 seconds PhoneHost waits for a touch's work; the app is then started anew.
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim serving = Task.Run(Sub()
-                                   For Each delay In {0, 12000}
-                                       Using client = listener.AcceptTcpClient(), stream = client.GetStream()
-                                           Dim request As New StreamReader(stream)
-                                           While request.ReadLine() <> ""
-                                           End While
-                                           Thread.Sleep(delay)
-                                           Dim body As Byte() = Text.Encoding.UTF8.GetBytes(List)
-                                           Dim head As Byte() = Text.Encoding.ASCII.GetBytes($"HTTP/1.0 200 OK{vbCrLf}Content-Length: {body.Length}{vbCrLf}Connection: close{vbCrLf}{vbCrLf}")
-                                           stream.Write(head.Concat(body).ToArray())
-                                       End Using
-                                   Next
-                               End Sub)
+        Dim listener As TcpListener = ServeSlowly(0, 12000)
         Dim phone As New PhoneSession
         Dim printed As String = phone.Run(Address(CType(listener.LocalEndpoint, IPEndPoint).Port).Concat(
             {"tap 导入", "start /MainPage.xaml", "wait 5", "start /MainPage.xaml", "tap 下一个"}).ToArray())
@@ -129,5 +136,24 @@ Public Class ImportTests
         Assert.DoesNotContain("新的生词本已经导入", printed)
         Assert.Equal(List, File.ReadAllText(Path.Combine(phone.Store, "abc.xml")))
         Assert.Contains("EngBox: zeal", PhoneSession.Screens(printed).Last())
+    End Sub
+
+    <Fact>
+    Public Sub ImportStartedAgainReplacesATransferThatIsStillQueued()
+        ' The first server holds abc.xml back for a minute, so its transfer is still queued when the
+        ' import is started again, at a second server.
+        Dim slow As TcpListener = ServeSlowly(0, 60000)
+        Dim port As Integer = FreePort()
+        Dim server As Process = StartServer(port)
+        Try
+            Dim printed As String = New PhoneSession().Run(Address(CType(slow.LocalEndpoint, IPEndPoint).Port).Concat(
+                {"tap 导入", "type Port " & port, "tap 导入", "back", "back", "tap 下一个"}).ToArray())
+            Assert.DoesNotContain("添加导入任务失败", printed)
+            Assert.Contains("新的生词本已经导入", printed)
+            Assert.Contains("EngBox: zeal", PhoneSession.Screens(printed).Last())
+        Finally
+            slow.Stop()
+            server.Kill()
+        End Try
     End Sub
 End Class

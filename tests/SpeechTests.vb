@@ -5,9 +5,9 @@ Imports System.Net.Sockets
 Imports Xunit
 
 ''' <summary>
-''' Speaking words, with DictServer on 127.0.0.1 as the app's proxy, holding abandon.mp3 (1234 bytes)
-''' and benefit.mp3 (777 bytes). In the sample list abandon's Audio tag is its 32-character media id;
-''' the other words have none.
+''' Speaking words, with DictServer on 127.0.0.1 as the app's proxy, holding abandon.mp3 (1234 bytes),
+''' benefit.mp3 (777 bytes) and zeal.mp3 (555 bytes), a word not in the list. In the sample list
+''' abandon's Audio tag is its 32-character media id; the other words have none.
 ''' </summary>
 Public Class SpeechTests
     Implements IDisposable
@@ -20,6 +20,7 @@ Public Class SpeechTests
         Dim folder As String = Directory.CreateTempSubdirectory("audio").FullName
         File.WriteAllBytes(Path.Combine(folder, "abandon.mp3"), New Byte(1233) {})
         File.WriteAllBytes(Path.Combine(folder, "benefit.mp3"), New Byte(776) {})
+        File.WriteAllBytes(Path.Combine(folder, "zeal.mp3"), New Byte(554) {})
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
@@ -70,6 +71,14 @@ Public Class SpeechTests
         Assert.EndsWith(".mp3 -> 200 OK", asked(2).TrimEnd())
         Assert.Equal(1234, New FileInfo(Path.Combine(Phone.Store, "audio", "abandon.mp3")).Length)
         Assert.Equal(777, New FileInfo(Path.Combine(Phone.Store, "audio", "benefit.mp3")).Length)
+    End Sub
+
+    <Fact>
+    Public Sub ATileWordNotInTheListIsSpokenByItsOwnName()
+        Dim printed As String = Phone.Run("start /MainPage.xaml?q=zeal", "tap 发音")
+        Assert.Contains("[MediaElement] plays 555 bytes", printed)
+        Assert.Contains("GET http://dict.bing.com.cn/?view=touch&q=zeal -> 200", Requests.ToString())
+        Assert.True(File.Exists(Path.Combine(Phone.Store, "audio", "zeal.mp3")))
     End Sub
 
     <Fact>

@@ -20,11 +20,13 @@ Public Class TileTests
     <Fact>
     Public Sub PinningAPinnedWordAsksBeforeReplacingItsTile()
         Dim printed As String = New PhoneSession().Run("slide WordSlider 1", "tap 固定到开始屏幕", "tap StackPanel1",
-            "tap 固定到开始屏幕", "tap StackPanel1", "cancel", "tap 固定到开始屏幕", "tap StackPanel1", "ok", "tiles")
+            "tap 固定到开始屏幕", "tap StackPanel1", "cancel", "tap 固定到开始屏幕", "tap StackPanel1", "ok", "tiles",
+            "start /MainPage.xaml?q=aband", "tap 固定到开始屏幕", "tap StackPanel1", "tiles")
         Assert.Contains("Symbox: [əˈbændən]", printed)
         Assert.Equal(2, printed.Split("[MessageBox] A host with the same name is already pined").Length - 1)
         Assert.Equal(1, printed.Split("[Start] removed tile /MainPage.xaml?q=abandon").Length - 1)
         Assert.Equal("[Start] tile /" & vbLf & "[Start] tile /MainPage.xaml?q=abandon", printed.Split("> tiles")(1).Split(vbLf & "--- ")(0).Trim())
+        Assert.EndsWith("?q=abandon" & vbLf & "[Start] tile /MainPage.xaml?q=aband", printed.Split("> tiles")(2).Split(vbLf & "--- ")(0).Trim())
     End Sub
 
     <Fact>
@@ -44,7 +46,7 @@ Public Class TileTests
         phone.Run()
         Dim images As String = Path.Combine(phone.Store, "Shared", "ShellContent")
         File.WriteAllText(Path.Combine(images, "unpinned.jpg"), "")
-        phone.Run("slide WordSlider 3", "tap 固定到开始屏幕", "tap StackPanel1", "back")
-        Assert.Equal({"curious.jpg", "curious_bak.jpg"}, Directory.GetFiles(images).Select(AddressOf Path.GetFileName).Order(StringComparer.Ordinal))
+        phone.Run("slide WordSlider 3", "tap 固定到开始屏幕", "tap StackPanel1", "start /MainPage.xaml?q=Zeal", "tap 固定到开始屏幕", "tap StackPanel1", "back")
+        Assert.Equal({"Zeal.jpg", "Zeal_bak.jpg", "curious.jpg", "curious_bak.jpg"}, Directory.GetFiles(images).Select(AddressOf Path.GetFileName).Order(StringComparer.Ordinal))
     End Sub
 End Class
