@@ -31,7 +31,6 @@ Partial Public Class ImportPage
     Private Sub StartImport_Click(sender As Object, e As EventArgs)
         ' This disposes earlier request objects and re-reads the list; transfers still queued from
         ' an earlier import are then removed, so the new one can take the same download location.
-        ClearDownloadQ()
         InitialTansferStatusCheck()
         ' Moves focus off the IP and port boxes before the request starts.
         DownloadProgress.Focus()
