@@ -176,43 +176,43 @@ Partial Public Class ImportPage
         ' Each key is saved as a trimmed string as soon as it is written. LoadIP reads the values
         ' back with the same key names.
         If settings.Contains("IP1") = False Then '如果本地存储中没有IP1这个Key
-            settings.Add("IP1", IP1.Text.ToString.Trim(" ")) '那么添加
+            settings.Add("IP1", IP1.Text.Trim(" ")) '那么添加
             settings.Save()
             '如果有的话
         Else
-            settings.Item("IP1") = IP1.Text.ToString.Trim(" ") '直接更新这个key的value为当前控件中的值
+            settings.Item("IP1") = IP1.Text.Trim(" ") '直接更新这个key的value为当前控件中的值
             settings.Save() '保存
         End If
 
         If settings.Contains("IP2") = False Then
-            settings.Add("IP2", IP2.Text.ToString.Trim(" "))
+            settings.Add("IP2", IP2.Text.Trim(" "))
             settings.Save()
         Else
-            settings.Item("IP2") = IP2.Text.ToString.Trim(" ")
+            settings.Item("IP2") = IP2.Text.Trim(" ")
             settings.Save()
         End If
 
         If settings.Contains("IP3") = False Then
-            settings.Add("IP3", IP3.Text.ToString.Trim(" "))
+            settings.Add("IP3", IP3.Text.Trim(" "))
             settings.Save()
         Else
-            settings.Item("IP3") = IP3.Text.ToString.Trim(" ")
+            settings.Item("IP3") = IP3.Text.Trim(" ")
             settings.Save()
         End If
 
         If settings.Contains("IP4") = False Then
-            settings.Add("IP4", IP4.Text.ToString.Trim(" "))
+            settings.Add("IP4", IP4.Text.Trim(" "))
             settings.Save()
         Else
-            settings.Item("IP4") = IP4.Text.ToString.Trim(" ")
+            settings.Item("IP4") = IP4.Text.Trim(" ")
             settings.Save()
         End If
 
         If settings.Contains("Port") = False Then
-            settings.Add("Port", Port.Text.ToString.Trim(" "))
+            settings.Add("Port", Port.Text.Trim(" "))
             settings.Save()
         Else
-            settings.Item("Port") = Port.Text.ToString.Trim(" ")
+            settings.Item("Port") = Port.Text.Trim(" ")
             settings.Save()
         End If
         '存储信息存储完毕
@@ -254,7 +254,7 @@ Partial Public Class ImportPage
     Private Overloads Sub AddTransferRequest()
         '第一步是构建Uri，这个在下载软件和导入页面都有
         Dim WC As New WebClient() '创建实例
-        Dim FileUri As String = "http://" + IP1.Text.ToString.Trim(" ") + "." + IP2.Text.ToString.Trim(" ") + "." + IP3.Text.ToString.Trim(" ") + "." + IP4.Text.ToString.Trim(" ") + ":" + Port.Text.ToString.Trim(" ")
+        Dim FileUri As String = "http://" + IP1.Text.Trim(" ") + "." + IP2.Text.Trim(" ") + "." + IP3.Text.Trim(" ") + "." + IP4.Text.Trim(" ") + ":" + Port.Text.Trim(" ")
 
         AddHandler WC.OpenReadCompleted, AddressOf WC_openreadCompleted '添加openReadCompleted事件处理程序
         InfoBox.Text &= vbCrLf & vbCrLf & "正在检测设备与电脑之间的连接..." '加一个info Box
@@ -262,7 +262,7 @@ Partial Public Class ImportPage
     End Sub
     Private Overloads Sub ConnectionTest()
         Dim WC As New WebClient() '创建实例
-        Dim FileUri As String = "http://" + IP1.Text.ToString.Trim(" ") + "." + IP2.Text.ToString.Trim(" ") + "." + IP3.Text.ToString.Trim(" ") + "." + IP4.Text.ToString.Trim(" ") + ":" + Port.Text.ToString.Trim(" ")
+        Dim FileUri As String = "http://" + IP1.Text.Trim(" ") + "." + IP2.Text.Trim(" ") + "." + IP3.Text.Trim(" ") + "." + IP4.Text.Trim(" ") + ":" + Port.Text.Trim(" ")
 
         AddHandler WC.OpenReadCompleted, AddressOf WC2_openreadCompleted '添加openReadCompleted事件处理程序
         InfoBox.Text &= vbCrLf & vbCrLf & "正在检测设备与电脑之间的连接..." '加一个info Box
@@ -283,7 +283,7 @@ Partial Public Class ImportPage
             InfoBox.Text &= vbCrLf & "设备与电脑之间连接正常！正在导入..."
             e.Result.Close()
 
-            Dim FileUri As String = "http://" + IP1.Text.ToString.Trim(" ") + "." + IP2.Text.ToString.Trim(" ") + "." + IP3.Text.ToString.Trim(" ") + "." + IP4.Text.ToString.Trim(" ") + ":" + Port.Text.ToString.Trim(" ") + "/abc.xml" '获得Uri
+            Dim FileUri As String = "http://" + IP1.Text.Trim(" ") + "." + IP2.Text.Trim(" ") + "." + IP3.Text.Trim(" ") + "." + IP4.Text.Trim(" ") + ":" + Port.Text.Trim(" ") + "/abc.xml" '获得Uri
             ' The address is saved only after the server answered the probe, so an unreachable
             ' address is never remembered.
             SaveIP() '把IP存到isolatedStorage中
@@ -320,7 +320,7 @@ Partial Public Class ImportPage
             ' When the probe fails, the same address is opened in the phone browser so the user
             ' can see what it returns.
             Dim WT As New WebBrowserTask()
-            Dim GBWUri As String = "http://" + IP1.Text.ToString.Trim(" ") + "." + IP2.Text.ToString.Trim(" ") + "." + IP3.Text.ToString.Trim(" ") + "." + IP4.Text.ToString.Trim(" ") + ":" + Port.Text.ToString.Trim(" ")
+            Dim GBWUri As String = "http://" + IP1.Text.Trim(" ") + "." + IP2.Text.Trim(" ") + "." + IP3.Text.Trim(" ") + "." + IP4.Text.Trim(" ") + ":" + Port.Text.Trim(" ")
             WT.Uri = New System.Uri(GBWUri, UriKind.Absolute)
             WT.Show()
         End If

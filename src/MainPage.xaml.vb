@@ -320,10 +320,9 @@ Partial Public Class MainPage
     End Sub
     Private Sub PlayBtn_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim PlayBtn As ApplicationBarIconButton = sender
-        Dim ButtonText As String = PlayBtn.Text
         ' The play/stop state is read from the button text. The strings here must match those set
         ' in OnNavigatedTo and below.
-        Select Case ButtonText
+        Select Case PlayBtn.Text
             Case "自动播放"
                 ' The definition is revealed by a 1-second timer. With a 1-second interval the
                 ' next card would arrive just as it reappears, so dimming is only used for longer
@@ -576,7 +575,7 @@ Partial Public Class MainPage
         Dim Rnd As New Random
         ' Random.Next excludes its upper bound, so any word can be picked. With an empty list it
         ' returns 0, which ShowPhrase ignores.
-        Dim SelIndex As Integer = Rnd.Next(0, upper).ToString("N0")
+        Dim SelIndex As Integer = Rnd.Next(0, upper)
         ShowPhrase(SelIndex)
         CurrentIndex = SelIndex
     End Sub
@@ -711,9 +710,8 @@ Partial Public Class MainPage
     End Sub
     Private Sub CleanUp()
         Dim ActiveTileList As New List(Of String)
-        Dim ActiveTiles = ShellTile.ActiveTiles
         Dim ApplicationTilesInfo As String = ""
-        For Each ApplicationTile As ShellTile In ActiveTiles
+        For Each ApplicationTile As ShellTile In ShellTile.ActiveTiles
             Dim ThisUri As String = System.Net.HttpUtility.UrlDecode(ApplicationTile.NavigationUri.OriginalString)
             If ThisUri.Length > 17 Then
                 ' This uses the same 17-character prefix as the launch parsing in OnNavigatedTo.

@@ -123,8 +123,7 @@ Partial Public Class Skydrive
                     Dim itemname As TextBlock = DirectCast(_returnedSP.Children(1), TextBlock)
                     itemname.Foreground = New SolidColorBrush(Colors.Black)
                 Next
-                Dim sp_returned As Object = SkydriveFolders.SelectedItem
-                Dim sp As StackPanel = DirectCast(sp_returned, StackPanel)
+                Dim sp As StackPanel = DirectCast(SkydriveFolders.SelectedItem, StackPanel)
                 Dim itemname1 As TextBlock = DirectCast(sp.Children(1), TextBlock)
                 itemname1.Foreground = New SolidColorBrush(Color.FromArgb(255, 9, 74, 178))
             End If
@@ -136,9 +135,7 @@ Partial Public Class Skydrive
         _brush.Stretch = Stretch.None
 
 
-        Dim thumbnail As String = itemtype
-
-        Select Case thumbnail
+        Select Case itemtype
             Case "folder"
                 _brush.ImageSource = New BitmapImage(New Uri("Images/folder.png", UriKind.Relative))
             Case "album", "uploadalbum"
