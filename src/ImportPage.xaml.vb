@@ -251,7 +251,7 @@ Partial Public Class ImportPage
         transferRequests = BackgroundTransferService.Requests
 
     End Sub
-    Private Overloads Sub AddTransferRequest()
+    Private Sub AddTransferRequest()
         '第一步是构建Uri，这个在下载软件和导入页面都有
         Dim WC As New WebClient() '创建实例
         Dim FileUri As String = "http://" + IP1.Text.Trim(" ") + "." + IP2.Text.Trim(" ") + "." + IP3.Text.Trim(" ") + "." + IP4.Text.Trim(" ") + ":" + Port.Text.Trim(" ")
@@ -260,7 +260,7 @@ Partial Public Class ImportPage
         InfoBox.Text &= vbCrLf & vbCrLf & "正在检测设备与电脑之间的连接..." '加一个info Box
         WC.OpenReadAsync(New System.Uri(FileUri)) '真正开始下载
     End Sub
-    Private Overloads Sub ConnectionTest()
+    Private Sub ConnectionTest()
         Dim WC As New WebClient() '创建实例
         Dim FileUri As String = "http://" + IP1.Text.Trim(" ") + "." + IP2.Text.Trim(" ") + "." + IP3.Text.Trim(" ") + "." + IP4.Text.Trim(" ") + ":" + Port.Text.Trim(" ")
 

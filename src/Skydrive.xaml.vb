@@ -22,7 +22,7 @@ Partial Public Class Skydrive
         InitializeComponent()
     End Sub
 
-    Protected Overloads Overrides Sub OnNavigatedTo(e As System.Windows.Navigation.NavigationEventArgs)
+    Protected Overrides Sub OnNavigatedTo(e As System.Windows.Navigation.NavigationEventArgs)
         ' An existing session skips sign-in and reopens the folder stored in
         ' App.UploadDestination.
         If (App.session IsNot Nothing) Then
@@ -41,7 +41,7 @@ Partial Public Class Skydrive
         ' one.
         progressbar1.IsIndeterminate = False
         ApplicationTitle.Text = "Skydrive 就绪"
-        If e.[Error] Is Nothing Then
+        If e.Error Is Nothing Then
             SkydriveFolders.Items.Clear()
 
             ' This replaces ReturnedData with the new folder's entries, so the list was cleared
