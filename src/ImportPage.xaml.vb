@@ -293,10 +293,10 @@ Partial Public Class ImportPage
 
             ' Create the new transfer request, passing in the URI of the file to 
             ' be transferred.
-            Dim transferRequest1 = New BackgroundTransferRequest(DownloadFromUri)
+            Dim transferRequest = New BackgroundTransferRequest(DownloadFromUri)
 
             ' Set the transfer method. GET and POST are supported.
-            transferRequest1.Method = "GET"
+            transferRequest.Method = "GET"
 
             ' Get the URI to use for the downloaded file. The new file must be
             ' in isolated storage and the specified path is relative to the 
@@ -305,14 +305,14 @@ Partial Public Class ImportPage
             Dim DownloadToUri = New Uri("shared/transfers/abc.xml", UriKind.RelativeOrAbsolute)
 
             ' Set the URI for the downloaded file.
-            transferRequest1.DownloadLocation = DownloadToUri
+            transferRequest.DownloadLocation = DownloadToUri
             '添加下载任务
             Try
-                BackgroundTransferService.Add(transferRequest1)
+                BackgroundTransferService.Add(transferRequest)
                 ' Handlers are attached only after Add succeeds. A rejected request never reports
                 ' status or progress.
-                AddHandler transferRequest1.TransferStatusChanged, AddressOf transfer_TransferStatusChanged
-                AddHandler transferRequest1.TransferProgressChanged, AddressOf transferrequest_progressChanged
+                AddHandler transferRequest.TransferStatusChanged, AddressOf transfer_TransferStatusChanged
+                AddHandler transferRequest.TransferProgressChanged, AddressOf transferrequest_progressChanged
             Catch ex As InvalidOperationException
                 MessageBox.Show("请确认您输入了正确的IP及端口。" + vbCrLf + ex.Message, "添加导入任务失败", MessageBoxButton.OK)
             End Try
@@ -320,8 +320,8 @@ Partial Public Class ImportPage
             ' When the probe fails, the same address is opened in the phone browser so the user
             ' can see what it returns.
             Dim WT As New WebBrowserTask()
-            Dim GBWUri As String = "http://" + IP1.Text.Trim(" ") + "." + IP2.Text.Trim(" ") + "." + IP3.Text.Trim(" ") + "." + IP4.Text.Trim(" ") + ":" + Port.Text.Trim(" ")
-            WT.Uri = New System.Uri(GBWUri, UriKind.Absolute)
+            Dim BrowserUri As String = "http://" + IP1.Text.Trim(" ") + "." + IP2.Text.Trim(" ") + "." + IP3.Text.Trim(" ") + "." + IP4.Text.Trim(" ") + ":" + Port.Text.Trim(" ")
+            WT.Uri = New System.Uri(BrowserUri, UriKind.Absolute)
             WT.Show()
         End If
     End Sub

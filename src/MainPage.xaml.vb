@@ -32,7 +32,7 @@ Partial Public Class MainPage
     Dim CurrentIndex As Integer
     Dim DelayShow As Boolean = False
     Dim Timer As New DispatcherTimer
-    Dim Timer2 As New DispatcherTimer
+    Dim DefiTimer As New DispatcherTimer
     Dim PhraseToDownload As String = ""
     Dim AutoSpeak As Boolean
     Dim autoplayinterval As Integer
@@ -48,7 +48,7 @@ Partial Public Class MainPage
         ' Autoplay is reset on every arrival, for example when returning from settings, so a
         ' changed interval takes effect on the next start.
         Timer.Stop()
-        Timer2.Stop()
+        DefiTimer.Stop()
         ' Application bar buttons are addressed by position: index 2 is the play button and index
         ' 3 is the speak button.
         Dim PlayBtn As ApplicationBarIconButton = ApplicationBar.Buttons(2)
@@ -209,11 +209,11 @@ Partial Public Class MainPage
 
         If DelayShow = True Then
             DefiBox.Opacity = 0.1
-            Timer2.Interval = New TimeSpan(0, 0, 1)
-            ' The handler is removed before it is added so each card attaches timer2_ticked once.
-            RemoveHandler Timer2.Tick, AddressOf timer2_ticked
-            AddHandler Timer2.Tick, AddressOf timer2_ticked
-            Timer2.Start()
+            DefiTimer.Interval = New TimeSpan(0, 0, 1)
+            ' The handler is removed before it is added so each card attaches DefiTimer_Tick once.
+            RemoveHandler DefiTimer.Tick, AddressOf DefiTimer_Tick
+            AddHandler DefiTimer.Tick, AddressOf DefiTimer_Tick
+            DefiTimer.Start()
         End If
         If CurrentIndex > -1 And CurrentIndex < ListOfPhrases.Count Then
             Dim p As Phrase = ListOfPhrases(CurrentIndex)
@@ -282,9 +282,9 @@ Partial Public Class MainPage
     Private Sub ReadISOStore()
         Using IsoStore As IsolatedStorageFile = IsolatedStorageFile.GetUserStoreForApplication
             If IsoStore.FileExists("abc.xml") Then
-                Using myAvrStream As IsolatedStorageFileStream = IsoStore.OpenFile("abc.xml", _
+                Using isoFileStream As IsolatedStorageFileStream = IsoStore.OpenFile("abc.xml", _
                     FileMode.Open)
-                    PhraseXML = XDocument.Load(myAvrStream)
+                    PhraseXML = XDocument.Load(isoFileStream)
                     PreparePhraseList(PhraseXML)
 
 
@@ -299,8 +299,8 @@ Partial Public Class MainPage
             End If
         End Using
     End Sub
-    Private Sub timer2_ticked(ByVal sender As Object, ByVal e As EventArgs)
-        Timer2.Stop()
+    Private Sub DefiTimer_Tick(ByVal sender As Object, ByVal e As EventArgs)
+        DefiTimer.Stop()
         DefiBox.Opacity = 1
     End Sub
     Private Sub WordSlider_ManipulationCompleted(ByVal sender As System.Object, ByVal e As System.Windows.Input.ManipulationCompletedEventArgs) Handles WordSlider.ManipulationCompleted
@@ -393,24 +393,24 @@ Partial Public Class MainPage
     Private Sub wc_downloadstringcompleted(ByVal sender As Object, ByVal e As DownloadStringCompletedEventArgs)
         Dim AudioLink As String = "http://media.engkoo.com:8129/en-uk/"
         If e.Error Is Nothing Then
-            Dim tmp As String = e.Result
+            Dim html As String = e.Result
             Try
                 ' The 11 skips the 9 characters of "data-hmp3" plus the =" that follows. If the
                 ' marker is absent, IndexOf returns -1 and reading starts at offset 10.
-                Dim startIdx As Integer = tmp.IndexOf("data-hmp3") + 11
-                Dim idString As String = tmp.Substring(startIdx, 32)
+                Dim startIdx As Integer = html.IndexOf("data-hmp3") + 11
+                Dim idString As String = html.Substring(startIdx, 32)
 
                 AudioLink = AudioLink & idString & ".mp3"
 
                 ' The 7 skips value=" including the quote. For the text value="apple" />, reading
                 ' starts at the a, and "/>" minus 2 lands on the closing quote, so the length is 5
                 ' and the result is "apple".
-                Dim valueidx As Integer = tmp.LastIndexOf("value=") + 7
-                Dim midx As Integer = tmp.IndexOf("/>", valueidx) - 2
+                Dim valueidx As Integer = html.LastIndexOf("value=") + 7
+                Dim midx As Integer = html.IndexOf("/>", valueidx) - 2
                 Dim tlen As Integer = midx - valueidx
                 ' The word as written on the dictionary page replaces the list's word. It becomes
                 ' the file name the audio is saved under.
-                PhraseToDownload = tmp.Substring(valueidx, tlen)
+                PhraseToDownload = html.Substring(valueidx, tlen)
 
                 DownloadAudio(AudioLink)
                 Return
@@ -791,8 +791,8 @@ Partial Public Class MainPage
         End If
 
     End Sub
-    Private Sub AddThisPhraseToCalendar(ByVal p1 As String)
-        ' The shown word becomes an all-day event of today in the calendar whose id is p1.
+    Private Sub AddThisPhraseToCalendar(ByVal calendarId As String)
+        ' The shown word becomes an all-day event of today in the calendar whose id is calendarId.
         Dim liveClient As New LiveConnectClient(App.session)
         Dim calendarEvent As New Dictionary(Of String, Object)()
         calendarEvent.Add("name", EngBox.Text)
@@ -801,7 +801,7 @@ Partial Public Class MainPage
         calendarEvent.Add("end_time", DateTime.Today.AddDays(1).ToString("s"))
         calendarEvent.Add("is_all_day_event", True)
         AddHandler liveClient.PostCompleted, AddressOf PhraseEvent_Added
-        liveClient.PostAsync(p1 & "/events", calendarEvent)
+        liveClient.PostAsync(calendarId & "/events", calendarEvent)
     End Sub
     Private Sub PhraseEvent_Added(ByVal sender As Object, ByVal e As LiveOperationCompletedEventArgs)
         If e.Error Is Nothing Then
